@@ -1,0 +1,4 @@
+Namespace VelriVan
+Partial Friend Class ResourceLoader
+End Class
+End Namespace
