@@ -13,9 +13,12 @@ End Interface
 Public Interface IPoint : Inherits IGeometry
     Property X As Double
     Property Y As Double
+    Property Z As Double
 End Interface
 Public Interface IPointCollection
     Sub AddPoint(ByVal inPoint As IPoint, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
+    ReadOnly Property PointCount As Integer
+    ReadOnly Property Point(ByVal i As Integer) As IPoint
 End Interface
 Public Interface IPolyline : Inherits IGeometry : End Interface
 Public Interface IPolygon : Inherits IGeometry : End Interface
@@ -64,6 +67,7 @@ End Class
 Public Class Point : Implements IPoint
     Public Property X As Double Implements IPoint.X
     Public Property Y As Double Implements IPoint.Y
+    Public Property Z As Double Implements IPoint.Z
     Public ReadOnly Property Envelope As IEnvelope Implements IGeometry.Envelope
         Get
             Return New Envelope With {.XMin = X, .YMin = Y, .XMax = X, .YMax = Y}
@@ -77,6 +81,16 @@ Public MustInherit Class PointSet : Implements IGeometry, IPointCollection
     Public Sub AddPoint(ByVal inPoint As IPoint, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements IPointCollection.AddPoint
         Points.Add(inPoint)
     End Sub
+    Public ReadOnly Property PointCount As Integer Implements IPointCollection.PointCount
+        Get
+            Return Points.Count
+        End Get
+    End Property
+    Public ReadOnly Property Point(ByVal i As Integer) As IPoint Implements IPointCollection.Point
+        Get
+            Return Points(i)
+        End Get
+    End Property
     Public ReadOnly Property Envelope As IEnvelope Implements IGeometry.Envelope
         Get
             Dim pEnv As New Envelope

@@ -186,6 +186,13 @@ Public Module runTIN
             If intReturn < 0 Then
                 intReturn = pTin.writeTin(sOutTinName, fRun)
             End If
+            If bP = True Then
+                'clean up
+                fRun.Close()
+                fRun.Dispose()
+            End If
+            pTin.release()
+            GC.Collect()
             tiPolygonZTin2ESRITin = intReturn
             Exit Function
         Catch e As Exception

@@ -1,0 +1,117 @@
+Imports VelriVan
+
+Namespace PelmeZo
+''' <summary>
+''' Reads and writes the binary feature file of the wizards: Int32 shape type (1 points, 3 polylines,
+''' 5 polygons), Int32 record count; per record Int32 id, tag, part count; per part Int32 point count;
+''' per point Double x, y, z and Int32 pType.
+''' </summary>
+Friend Module binFile
+
+    Friend Class binRecord
+        Friend id As Integer
+        Friend tag As Integer
+        Friend parts As New List(Of List(Of clsTopPnt))
+
+        Friend Sub New(ByVal iId As Integer, ByVal iTag As Integer)
+            id = iId
+            tag = iTag
+        End Sub
+    End Class
+
+    ''' <summary>Shows the message and returns the failure code.</summary>
+    Friend Function failWith(ByVal sMessage As String, ByVal sMethod As String, ByVal iCode As Integer) As Integer
+        Dialogs.CycleMsgBox(sMessage, sMethod, False)
+        Return iCode
+    End Function
+
+    ''' <summary>Reads the file into recs; -1, or E_FileNotRead after a message.</summary>
+    Friend Function readBinary(ByVal sFile As String, ByVal sMethod As String, ByRef iShape As Integer, ByVal recs As List(Of binRecord)) As Integer
+        Try
+            Using pReader As New System.IO.BinaryReader(System.IO.File.OpenRead(sFile))
+                iShape = pReader.ReadInt32()
+                For i As Integer = 1 To pReader.ReadInt32()
+                    Dim pRec As New binRecord(pReader.ReadInt32(), pReader.ReadInt32())
+                    For j As Integer = 1 To pReader.ReadInt32()
+                        Dim pPart As New List(Of clsTopPnt)
+                        For k As Integer = 1 To pReader.ReadInt32()
+                            pPart.Add(New clsTopPnt(pReader.ReadDouble(), pReader.ReadDouble(), pReader.ReadDouble()))
+                            pPart(pPart.Count - 1).pType = pReader.ReadInt32()
+                        Next
+                        pRec.parts.Add(pPart)
+                    Next
+                    recs.Add(pRec)
+                Next
+            End Using
+            Return -1
+        Catch ex As Exception
+            Return failWith("Unable to read " & sFile & ": " & ex.Message, sMethod, E_FileNotRead)
+        End Try
+    End Function
+
+    ''' <summary>Writes recs; -1, or E_NothingToWrite after a message when there is no record.</summary>
+    Friend Function writeBinary(ByVal sFile As String, ByVal sMethod As String, ByVal iShape As Integer, ByVal recs As List(Of binRecord)) As Integer
+        If recs.Count = 0 Then Return failWith("Nothing to write to " & sFile, sMethod, E_NothingToWrite)
+        Using pWriter As New System.IO.BinaryWriter(System.IO.File.Create(sFile))
+            pWriter.Write(iShape)
+            pWriter.Write(recs.Count)
+            For Each pRec As binRecord In recs
+                pWriter.Write(pRec.id)
+                pWriter.Write(pRec.tag)
+                pWriter.Write(pRec.parts.Count)
+                For Each pPart As List(Of clsTopPnt) In pRec.parts
+                    pWriter.Write(pPart.Count)
+                    For Each p As clsTopPnt In pPart
+                        pWriter.Write(p.x)
+                        pWriter.Write(p.y)
+                        pWriter.Write(p.z)
+                        pWriter.Write(p.pType)
+                    Next
+                Next
+            Next
+        End Using
+        Return -1
+    End Function
+
+    ''' <summary>The part with each arc (a centre of pType 1 or 2) replaced by points along it.</summary>
+    Friend Function straightPoints(ByVal pPart As List(Of clsTopPnt)) As List(Of clsTopPnt)
+        Dim pOut As New List(Of clsTopPnt)
+        For i As Integer = 0 To pPart.Count - 1
+            If pPart(i).pType = 0 OrElse i = 0 OrElse i = pPart.Count - 1 Then
+                pOut.Add(pPart(i))
+            Else
+                addArcPoints(pOut, pPart(i), pPart(i - 1), pPart(i + 1), True)
+            End If
+        Next
+        Return pOut
+    End Function
+
+    ''' <summary>
+    ''' Appends the polygons of pGeom, shells clockwise and holes counter-clockwise: with iId 0 one
+    ''' record per polygon (id 1..n), else one record of id iId holding them all.
+    ''' </summary>
+    Friend Sub addPolygons(ByVal recs As List(Of binRecord), ByVal pGeom As Geometry, ByVal iId As Integer, ByVal bHoles As Boolean)
+        Dim pRec As binRecord = Nothing
+        For g As Integer = 0 To pGeom.NumGeometries - 1
+            Dim pPoly As Polygon = TryCast(pGeom.GetGeometryN(g), Polygon)
+            If pPoly Is Nothing OrElse pPoly.IsEmpty Then Continue For
+            If pRec Is Nothing OrElse iId = 0 Then
+                pRec = New binRecord(If(iId = 0, recs.Count + 1, iId), 0)
+                recs.Add(pRec)
+            End If
+            pRec.parts.Add(ringPoints(pPoly.Shell.Coordinates, False))
+            If bHoles Then
+                For Each pHole As LinearRing In pPoly.Holes
+                    pRec.parts.Add(ringPoints(pHole.Coordinates, True))
+                Next
+            End If
+        Next
+    End Sub
+
+    Private Function ringPoints(ByVal pCoords As Coordinate(), ByVal bCCW As Boolean) As List(Of clsTopPnt)
+        Dim pRing As IEnumerable(Of Coordinate) = pCoords
+        If NetTopologySuite.Algorithm.Orientation.IsCCW(pCoords) <> bCCW Then pRing = pCoords.Reverse()
+        Return pRing.Select(Function(c) New clsTopPnt(c.X, c.Y, c.Z)).ToList()
+    End Function
+End Module
+End Namespace
