@@ -25,11 +25,19 @@ Friend Module binFile
         Return iCode
     End Function
 
-    ''' <summary>Reads the file into recs; -1, or E_FileNotRead after a message.</summary>
-    Friend Function readBinary(ByVal sFile As String, ByVal sMethod As String, ByRef iShape As Integer, ByVal recs As List(Of binRecord)) As Integer
+    ''' <summary>Reports a step through fRun when there is one.</summary>
+    Friend Sub rep(ByVal fRun As frmRun, ByVal sStep As String, ByVal iValue As Integer)
+        If fRun IsNot Nothing Then fRun.showStep(sStep, iValue)
+    End Sub
+
+    ''' <summary>
+    ''' Reads the file into recs and its shape type into iType; -1, or after a message E_FileNotRead,
+    ''' or E_WrongShape when iShape is not 0 and differs.
+    ''' </summary>
+    Friend Function readBinary(ByVal sFile As String, ByVal sMethod As String, ByVal iShape As Integer, ByRef iType As Integer, ByVal recs As List(Of binRecord)) As Integer
         Try
             Using pReader As New System.IO.BinaryReader(System.IO.File.OpenRead(sFile))
-                iShape = pReader.ReadInt32()
+                iType = pReader.ReadInt32()
                 For i As Integer = 1 To pReader.ReadInt32()
                     Dim pRec As New binRecord(pReader.ReadInt32(), pReader.ReadInt32())
                     For j As Integer = 1 To pReader.ReadInt32()
@@ -43,10 +51,11 @@ Friend Module binFile
                     recs.Add(pRec)
                 Next
             End Using
-            Return -1
         Catch ex As Exception
             Return failWith("Unable to read " & sFile & ": " & ex.Message, sMethod, E_FileNotRead)
         End Try
+        If iShape <> 0 AndAlso iType <> iShape Then Return failWith("Wrong shape type in " & sFile, sMethod, E_WrongShape)
+        Return -1
     End Function
 
     ''' <summary>Writes recs; -1, or E_NothingToWrite after a message when there is no record.</summary>

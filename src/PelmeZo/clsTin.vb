@@ -27,10 +27,6 @@ Public Class clsTin
     Private pOrigTris As New List(Of Integer())
     Private pFact As New GeometryFactory()
 
-    Private Sub rep(ByVal fRun As frmRun, ByVal sStep As String, ByVal iValue As Integer)
-        If fRun IsNot Nothing Then fRun.showStep(sStep, iValue)
-    End Sub
-
     Private Function coord(ByVal i As Integer) As Coordinate
         Return New CoordinateZ(pNodes(i).x, pNodes(i).y, pNodes(i).z)
     End Function
@@ -57,9 +53,26 @@ Public Class clsTin
         Return NetTopologySuite.Operation.Union.CascadedPolygonUnion.Union(pTriList.Select(Function(k) triPolygon(k)).ToList())
     End Function
 
+    Private Function nodeSites() As Geometry
+        Return pFact.CreateMultiPointFromCoords(Enumerable.Range(0, pNodes.Count).Select(Function(i) coord(i)).ToArray())
+    End Function
+
+    Private Function isHard(ByVal k As Integer, ByVal i As Integer) As Boolean
+        Return pHard.Contains(edgeKey(pTris(k)(i), pTris(k)((i + 1) Mod 3)))
+    End Function
+
     Private Function isInterior(ByVal k As Integer, ByVal i As Integer) As Boolean
         Dim n As Integer = pNbrs(k)(i)
-        Return n >= 0 AndAlso pTags(n) = pTags(k) AndAlso Not pHard.Contains(edgeKey(pTris(k)(i), pTris(k)((i + 1) Mod 3)))
+        Return n >= 0 AndAlso pTags(n) = pTags(k) AndAlso Not isHard(k, i)
+    End Function
+
+    ''' <summary>Each edge once, as (triangle, edge index).</summary>
+    Private Iterator Function uniqueEdges() As IEnumerable(Of (Integer, Integer))
+        For k As Integer = 0 To pTris.Count - 1
+            For i As Integer = 0 To 2
+                If pNbrs(k)(i) < 0 OrElse pNbrs(k)(i) > k Then Yield (k, i)
+            Next
+        Next
     End Function
 
     Private Sub setFuzzy(ByVal dFuzzy As Double)
@@ -67,18 +80,26 @@ Public Class clsTin
         dFuz = dFuzzy
         pGrid.Clear()
         For i As Integer = 0 To pNodes.Count - 1
-            cellOf(pNodes(i).x, pNodes(i).y).Add(i)
+            addToGrid(i)
         Next
     End Sub
 
-    Private Function cellOf(ByVal x As Double, ByVal y As Double) As List(Of Integer)
-        Dim pKey As (Long, Long) = If(dFuz > 0, (CLng(Math.Floor(x / dFuz)), CLng(Math.Floor(y / dFuz))), (BitConverter.DoubleToInt64Bits(x), BitConverter.DoubleToInt64Bits(y)))
+    Private Function cellKey(ByVal x As Double, ByVal y As Double) As (Long, Long)
+        If dFuz > 0 Then Return (CLng(Math.Floor(x / dFuz)), CLng(Math.Floor(y / dFuz)))
+        Return (BitConverter.DoubleToInt64Bits(x), BitConverter.DoubleToInt64Bits(y))
+    End Function
+
+    Private Sub addToGrid(ByVal i As Integer)
         Dim pCell As List(Of Integer) = Nothing
-        If Not pGrid.TryGetValue(pKey, pCell) Then
-            pCell = New List(Of Integer)
-            pGrid(pKey) = pCell
-        End If
-        Return pCell
+        Dim pKey As (Long, Long) = cellKey(pNodes(i).x, pNodes(i).y)
+        If pGrid.TryGetValue(pKey, pCell) Then pCell.Add(i) Else pGrid(pKey) = New List(Of Integer) From {i}
+    End Sub
+
+    Private Function newNode(ByVal x As Double, ByVal y As Double, ByVal z As Double, ByVal iId As Integer) As Integer
+        pNodes.Add(New clsTopPnt(x, y, z))
+        pNodeIds.Add(iId)
+        addToGrid(pNodes.Count - 1)
+        Return pNodes.Count - 1
     End Function
 
     ''' <summary>The node closer than the fuzzy tolerance to (x, y), else a new node.</summary>
@@ -86,16 +107,15 @@ Public Class clsTin
         Dim r As Integer = If(dFuz > 0, 1, 0)
         For i As Integer = -r To r
             For j As Integer = -r To r
-                For Each n As Integer In cellOf(x + i * dFuz, y + j * dFuz)
+                Dim pCell As List(Of Integer) = Nothing
+                If Not pGrid.TryGetValue(cellKey(x + i * dFuz, y + j * dFuz), pCell) Then Continue For
+                For Each n As Integer In pCell
                     Dim d As Double = Math.Sqrt((pNodes(n).x - x) ^ 2 + (pNodes(n).y - y) ^ 2)
                     If d = 0 OrElse d < dFuz Then Return n
                 Next
             Next
         Next
-        pNodes.Add(New clsTopPnt(x, y, z))
-        pNodeIds.Add(iId)
-        cellOf(x, y).Add(pNodes.Count - 1)
-        Return pNodes.Count - 1
+        Return newNode(x, y, z, iId)
     End Function
 
     ''' <summary>
@@ -107,9 +127,8 @@ Public Class clsTin
         Dim recs As New List(Of binRecord)
         Dim iType As Integer
         rep(fRun, "Reading " & System.IO.Path.GetFileName(sFile), 10)
-        Dim iRet As Integer = readBinary(sFile, sMethod, iType, recs)
+        Dim iRet As Integer = readBinary(sFile, sMethod, iShape, iType, recs)
         If iRet <> -1 Then Return iRet
-        If iShape <> 0 AndAlso iType <> iShape Then Return failWith("Wrong shape type in " & sFile, sMethod, E_WrongShape)
         setFuzzy(dFuzzy)
         For Each pRec As binRecord In recs
             Dim pRings As New List(Of Coordinate())
@@ -177,7 +196,7 @@ Public Class clsTin
         If bFlat Then Return -2
         rep(fRun, "Triangulating " & pNodes.Count & " nodes", 40)
         Dim pBuilder As New NetTopologySuite.Triangulate.ConformingDelaunayTriangulationBuilder()
-        pBuilder.SetSites(pFact.CreateMultiPointFromCoords(Enumerable.Range(0, pNodes.Count).Select(Function(i) coord(i)).ToArray()))
+        pBuilder.SetSites(nodeSites())
         pSegTree = Nothing
         If pSegs.Count > 0 Then
             pSegTree = New NetTopologySuite.Index.Strtree.STRtree(Of Integer)
@@ -204,11 +223,8 @@ Public Class clsTin
                         Dim dF As Double = New LineSegment(coord(pSegs(s)(0)), coord(pSegs(s)(1))).ProjectionFactor(c(i))
                         dZ = pNodes(pSegs(s)(0)).z + dF * (pNodes(pSegs(s)(1)).z - pNodes(pSegs(s)(0)).z)
                     End If
-                    t(i) = pNodes.Count
+                    t(i) = newNode(c(i).X, c(i).Y, dZ, If(s >= 0, pNodeIds(pSegs(s)(0)), 0))
                     pIndex((c(i).X, c(i).Y)) = t(i)
-                    pNodes.Add(New clsTopPnt(c(i).X, c(i).Y, dZ))
-                    pNodeIds.Add(If(s >= 0, pNodeIds(pSegs(s)(0)), 0))
-                    cellOf(c(i).X, c(i).Y).Add(t(i))
                 End If
             Next
             Dim iSide As Integer = orientation(pNodes(t(0)), pNodes(t(1)), pNodes(t(2)))
@@ -224,7 +240,7 @@ Public Class clsTin
             For i As Integer = 0 To 2
                 Dim a As Integer = pTris(k)(i), b As Integer = pTris(k)((i + 1) Mod 3)
                 If Not pEdges.TryGetValue((b, a), pNb(i)) Then pNb(i) = -1
-                If segAt((pNodes(a).x + pNodes(b).x) / 2, (pNodes(a).y + pNodes(b).y) / 2) >= 0 Then pHard.Add(edgeKey(a, b))
+                If (pNb(i) < 0 OrElse pNb(i) > k) AndAlso segAt((pNodes(a).x + pNodes(b).x) / 2, (pNodes(a).y + pNodes(b).y) / 2) >= 0 Then pHard.Add(edgeKey(a, b))
             Next
             pNbrs.Add(pNb)
             pTags.Add(0)
@@ -299,15 +315,12 @@ Public Class clsTin
             For i As Integer = 0 To pNodes.Count - 1
                 pTinEdit.AddPointZ(esriPoint(i), pNodeIds(i))
             Next
-            For k As Integer = 0 To pTris.Count - 1
-                For i As Integer = 0 To 2
-                    Dim a As Integer = pTris(k)(i), b As Integer = pTris(k)((i + 1) Mod 3)
-                    If (pNbrs(k)(i) >= 0 AndAlso pNbrs(k)(i) < k) OrElse Not pHard.Contains(edgeKey(a, b)) Then Continue For
-                    Dim pLine As ESRI.ArcGIS.Geometry.IPointCollection = New ESRI.ArcGIS.Geometry.Polyline
-                    pLine.AddPoint(esriPoint(a))
-                    pLine.AddPoint(esriPoint(b))
-                    pTinEdit.AddShapeZ(pLine, ESRI.ArcGIS.Geodatabase.esriTinSurfaceType.esriTinHardLine, pNodeIds(a), True)
-                Next
+            For Each e As (k As Integer, i As Integer) In uniqueEdges().Where(Function(u) isHard(u.Item1, u.Item2))
+                Dim a As Integer = pTris(e.k)(e.i), b As Integer = pTris(e.k)((e.i + 1) Mod 3)
+                Dim pLine As ESRI.ArcGIS.Geometry.IPointCollection = New ESRI.ArcGIS.Geometry.Polyline
+                pLine.AddPoint(esriPoint(a))
+                pLine.AddPoint(esriPoint(b))
+                pTinEdit.AddShapeZ(pLine, ESRI.ArcGIS.Geodatabase.esriTinSurfaceType.esriTinHardLine, pNodeIds(a), True)
             Next
             pTinEdit.SaveAs(sTinName, True)
             Return -1
@@ -426,15 +439,12 @@ Public Class clsTin
         If sOption <> "EDGES" AndAlso sOption <> "HARD" Then Return failWith("Unknown option " & sOption, "ExtractEdges", E_UnknownOption)
         rep(fRun, "Extracting edges", 80)
         Dim recs As New List(Of binRecord)
-        For k As Integer = 0 To pTris.Count - 1
-            For i As Integer = 0 To 2
-                Dim a As Integer = pTris(k)(i), b As Integer = pTris(k)((i + 1) Mod 3)
-                Dim bHard As Boolean = pHard.Contains(edgeKey(a, b))
-                If (pNbrs(k)(i) >= 0 AndAlso pNbrs(k)(i) < k) OrElse (sOption = "HARD" AndAlso Not bHard) Then Continue For
-                Dim pRec As New binRecord(recs.Count + 1, If(bHard, 1, 0))
-                pRec.parts.Add(New List(Of clsTopPnt) From {nodePnt(a), nodePnt(b)})
-                recs.Add(pRec)
-            Next
+        For Each e As (k As Integer, i As Integer) In uniqueEdges()
+            Dim bHard As Boolean = isHard(e.k, e.i)
+            If sOption = "HARD" AndAlso Not bHard Then Continue For
+            Dim pRec As New binRecord(recs.Count + 1, If(bHard, 1, 0))
+            pRec.parts.Add(New List(Of clsTopPnt) From {nodePnt(pTris(e.k)(e.i)), nodePnt(pTris(e.k)((e.i + 1) Mod 3))})
+            recs.Add(pRec)
         Next
         Return writeBinary(sOut, "ExtractEdges", 3, recs)
     End Function
@@ -513,7 +523,7 @@ Public Class clsTin
     ''' <summary>A Voronoi cell per node, clipped to the nodes' envelope grown by dBufferDist; id = the node's id.</summary>
     Public Function createThiessen(ByVal sOut As String, ByVal dBufferDist As Double, ByVal fRun As frmRun) As Integer
         rep(fRun, "Creating Thiessen polygons", 60)
-        Dim pSites As Geometry = pFact.CreateMultiPointFromCoords(Enumerable.Range(0, pNodes.Count).Select(Function(i) coord(i)).ToArray())
+        Dim pSites As Geometry = nodeSites()
         Dim pClip As Envelope = pSites.EnvelopeInternal.Copy()
         pClip.ExpandBy(dBufferDist)
         Dim pBuilder As New NetTopologySuite.Triangulate.VoronoiDiagramBuilder()
@@ -652,7 +662,7 @@ Public Class clsTin
     Public Function createPolygonsfromObject(ByVal sOut As String, ByVal fRun As frmRun) As Integer
         rep(fRun, "Creating polygons", 70)
         Dim recs As New List(Of binRecord)
-        Dim bSoft As Func(Of Integer, Integer, Boolean) = Function(k, i) i < 0 OrElse Not pHard.Contains(edgeKey(pTris(k)(i), pTris(k)((i + 1) Mod 3)))
+        Dim bSoft As Func(Of Integer, Integer, Boolean) = Function(k, i) i < 0 OrElse Not isHard(k, i)
         For Each pGroup As List(Of Integer) In groupsOf(bSoft)
             If pGroup.Any(Function(k) Enumerable.Range(0, 3).Any(Function(i) pNbrs(k)(i) < 0 AndAlso bSoft(k, i))) Then Continue For
             addPolygons(recs, unionOf(pGroup), 0, True)

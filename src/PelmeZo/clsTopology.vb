@@ -12,17 +12,12 @@ Public Class clsTopology
     Private pNodeCount As Integer
     Private pRecs As New List(Of binRecord)
 
-    Private Sub rep(ByVal fRun As frmRun, ByVal sStep As String, ByVal iValue As Integer)
-        If fRun IsNot Nothing Then fRun.showStep(sStep, iValue)
-    End Sub
-
     Public Function createTopology(ByVal sFile As String, ByVal fRun As frmRun) As Integer
         Dim recs As New List(Of binRecord)
         Dim iType As Integer
         rep(fRun, "Reading " & System.IO.Path.GetFileName(sFile), 10)
-        Dim iRet As Integer = readBinary(sFile, "createTopology", iType, recs)
+        Dim iRet As Integer = readBinary(sFile, "createTopology", 3, iType, recs)
         If iRet <> -1 Then Return iRet
-        If iType <> 3 Then Return failWith("Wrong shape type in " & sFile, "createTopology", E_WrongShape)
         Dim pNodes As New Dictionary(Of (Double, Double), Integer)
         For Each pPart As List(Of clsTopPnt) In recs.SelectMany(Function(r) r.parts)
             If pPart.Count < 2 OrElse (pPart.Count = 2 AndAlso pPart(0).x = pPart(1).x AndAlso pPart(0).y = pPart(1).y) Then Continue For
