@@ -63,11 +63,15 @@ Public Class PolygonTests
     End Sub
 
     <Fact> Public Sub AggregationBridgesNarrowGaps()
-        Dim sTwo As String = WriteBin("squares.bin", 5, 3, {Square(0, 0, 10)}, {Square(11, 0, 10)})
-        Assert.Equal(-1, tiAggregatePolygons(sTwo, sOut, 0, 2, False, 0))
-        Assert.Equal({-210.0}, Areas())
-        Assert.Equal(-1, tiAggregatePolygons(sTwo, sOut, 0, 0.5, True, 0))
-        Assert.Equal({-100.0, -100.0}, Areas())
+        ' Boxes 0..10 x 0..5 and 0..10 x 6..11, 1 apart; the box 30..35 x 0..5 lies 20 away, reached
+        ' only by long thin triangles such as (10, 5), (10, 6), (35, 5), which stay out.
+        Dim sBoxes As String = WriteBin("boxes.bin", 5, 3,
+            {New Double() {0, 0, 0, 0, 5, 0, 10, 5, 0, 10, 0, 0, 0, 0, 0}},
+            {New Double() {0, 6, 0, 0, 11, 0, 10, 11, 0, 10, 6, 0, 0, 6, 0}}, {Square(30, 0, 5)})
+        Assert.Equal(-1, tiAggregatePolygons(sBoxes, sOut, 0, 1.5, False, 0))
+        Assert.Equal({-110.0, -25.0}, Areas().OrderBy(Function(a) a))
+        Assert.Equal(-1, tiAggregatePolygons(sBoxes, sOut, 0, 0.5, True, 0))
+        Assert.Equal({-50.0, -50.0, -25.0}, Areas().OrderBy(Function(a) a))
     End Sub
 
     <Fact> Public Sub GapsAreSharedOutAndBaysStayOpen()
@@ -102,6 +106,14 @@ Public Class PolygonTests
         Assert.Equal(95 / 2, dLength(), 9)
         Assert.Equal(-1, tiCreateCenterlines(sStrip, sOut, 0, 0, 100, "MEDIAL-AXES", False, 0))
         Assert.Contains(ReadBin(sOut), Function(r) r.Parts(0).Length > 10 AndAlso r.Parts(0).All(Function(p) Math.Abs(p(1) - 5) < 0.000001))
+        ' An L, the third record, whose TIN has triangles in its notch outside the polygon.
+        Dim sL As String = WriteBin("l.bin", 5, 3, {Square(100, 0, 5)}, {Square(200, 0, 5)}, {New Double() {0, 0, 0, 0, 40, 0, 8, 40, 0, 8, 8, 0, 40, 8, 0, 40, 0, 0, 0, 0, 0}})
+        Dim iRet As Integer
+        Assert.Empty(ClosingBoxes(Sub() iRet = tiCreateCenterlines(sL, sOut, 0, 0, 100, "MEDIAL-AXES", False, 0)))
+        Assert.Equal(-1, iRet)
+        Dim pAxes As Double()() = ReadBin(sOut).Where(Function(r) r.Id = 3).SelectMany(Function(r) r.Parts(0)).ToArray()
+        Assert.NotEmpty(pAxes)
+        Assert.All(pAxes, Sub(p) Assert.True(p(0) >= 0 AndAlso p(1) >= 0 AndAlso (p(0) <= 8.000001 AndAlso p(1) <= 40.000001 OrElse p(1) <= 8.000001 AndAlso p(0) <= 40.000001)))
         Assert.Equal(0, tiCreateCenterlines(sStrip, sOut, 0, 0, 100, "SKELETON", False, 0))
     End Sub
 

@@ -4,7 +4,9 @@ Namespace PelmeZo
 ''' <summary>
 ''' Reads and writes the binary feature file of the wizards: Int32 shape type (1 points, 3 polylines,
 ''' 5 polygons), Int32 record count; per record Int32 id, tag, part count; per part Int32 point count;
-''' per point Double x, y, z and Int32 pType.
+''' per point Double x, y, z and Int32 pType; little-endian, as BinaryWriter writes it. pType 0 is a
+''' vertex, 1 and 2 the centre of an arc from the vertex before to the vertex after (1 rising angle,
+''' 2 falling); z NaN is no height. Rings are closed, clockwise shells and counter-clockwise holes.
 ''' </summary>
 Friend Module binFile
 

@@ -542,16 +542,21 @@ Public Class clsTin
         Return writeBinary(sOut, "createThiessen", 5, recs)
     End Function
 
-    ''' <summary>The smallest height of triangle k.</summary>
-    Private Function triWidth(ByVal k As Integer) As Double
-        Return 2 * triPolygon(k).Area / Math.Max(edgeLen(k, 0), Math.Max(edgeLen(k, 1), edgeLen(k, 2)))
+    ''' <summary>
+    ''' The gap triangle k bridges: the least distance from a hard edge to the node opposite it; with
+    ''' no hard edge, its longest edge.
+    ''' </summary>
+    Private Function triGap(ByVal k As Integer) As Double
+        Dim pHardEdges As List(Of Integer) = Enumerable.Range(0, 3).Where(Function(i) isHard(k, i)).ToList()
+        If pHardEdges.Count = 0 Then Return Math.Max(edgeLen(k, 0), Math.Max(edgeLen(k, 1), edgeLen(k, 2)))
+        Return pHardEdges.Min(Function(i) New LineSegment(coord(pTris(k)(i)), coord(pTris(k)((i + 1) Mod 3))).Distance(coord(pTris(k)((i + 2) Mod 3))))
     End Function
 
-    ''' <summary>Union of the polygons and of the triangles outside them no wider than dAggTol.</summary>
+    ''' <summary>Union of the polygons and of the triangles outside them whose gap is no more than dAggTol.</summary>
     Public Function aggregatePolygons(ByVal sOut As String, ByVal dAggTol As Double, ByVal fRun As frmRun) As Integer
         rep(fRun, "Aggregating polygons", 70)
         Dim recs As New List(Of binRecord)
-        addPolygons(recs, unionOf(Enumerable.Range(0, pTris.Count).Where(Function(k) pTags(k) > 0 OrElse triWidth(k) <= dAggTol)), 0, True)
+        addPolygons(recs, unionOf(Enumerable.Range(0, pTris.Count).Where(Function(k) pTags(k) > 0 OrElse triGap(k) <= dAggTol)), 0, True)
         Return writeBinary(sOut, "aggregatePolygons", 5, recs)
     End Function
 
@@ -635,6 +640,7 @@ Public Class clsTin
         Dim pPieces As New Dictionary(Of Integer, List(Of Geometry))
         Dim pAreas As New Dictionary(Of Integer, Geometry)
         For k As Integer = 0 To pTris.Count - 1
+            If pTags(k) = 0 Then Continue For
             For i As Integer = 0 To 2
                 Dim n As Integer = pNbrs(k)(i)
                 If n < k OrElse Not isInterior(k, i) Then Continue For
