@@ -98,6 +98,22 @@ Public Class TinTests
         Assert.Equal("5/1:5;5;7", Pts(ReadBin(sOut)))
     End Sub
 
+    <Fact> Public Sub BreakLinesAreExactlyTheHardEdges()
+        ' Five rows of nearly straight break lines, each row shifted against the one before.
+        Dim pRows As Double()()() = Enumerable.Range(0, 5).Select(Function(r) {Enumerable.Range(0, 11).SelectMany(Function(j) New Double() {5 * j + 0.37 * r, 10 * r + 0.1 * Math.Sin(5 * j), r}).ToArray()}).ToArray()
+        Assert.Equal(-1, tiCreateESRITin(WriteBin("rows.bin", 3, 3, pRows), sTin, 0.001, C_Tinline, False, 0))
+        Assert.Equal(-1, tiEdgesFromESRITin(sTin, sOut, "HARD", False, 0))
+        Dim pSegs As List(Of (Integer, Nts.LineSegment)) = Enumerable.Range(0, 5).SelectMany(Function(r) Enumerable.Range(1, 10).Select(Function(j) (r, New Nts.LineSegment(pRows(r)(0)(3 * j - 3), pRows(r)(0)(3 * j - 2), pRows(r)(0)(3 * j), pRows(r)(0)(3 * j + 1))))).ToList()
+        Dim dLength As Double = 0
+        For Each pEdge As Rec In ReadBin(sOut, 3)
+            Dim a As New Nts.Coordinate(pEdge.Parts(0)(0)(0), pEdge.Parts(0)(0)(1)), b As New Nts.Coordinate(pEdge.Parts(0)(1)(0), pEdge.Parts(0)(1)(1))
+            Assert.Contains(pSegs, Function(s) s.Item2.Distance(a) < 0.000001 AndAlso s.Item2.Distance(b) < 0.000001 AndAlso Math.Abs(pEdge.Parts(0)(0)(2) - s.Item1) < 0.000001)
+            dLength += a.Distance(b)
+        Next
+        Assert.Equal(pSegs.Sum(Function(s) s.Item2.Length), dLength, 6)
+        Assert.Equal(-1, tiNodesFromESRITin(sTin, sOut, False, 0))
+    End Sub
+
     <Fact> Public Sub ModifiedNodesTakeTheOriginalSurface()
         ' The original surface is z = x + y.
         Assert.Equal(-1, tiCreateESRITin(WritePoints("plane.bin", 0, 0, 0, 10, 0, 10, 10, 10, 20, 0, 10, 10), sTin, 0, "", False, 0))

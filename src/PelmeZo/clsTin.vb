@@ -165,23 +165,33 @@ Public Class clsTin
         Return -1
     End Function
 
-    ''' <summary>The hard line through (x, y), or -1.</summary>
-    Private Function segAt(ByVal x As Double, ByVal y As Double) As Integer
-        If pSegTree Is Nothing Then Return -1
+    ''' <summary>The hard lines through (x, y).</summary>
+    Private Function segsAt(ByVal x As Double, ByVal y As Double) As List(Of Integer)
+        Dim pOn As New List(Of Integer)
+        If pSegTree Is Nothing Then Return pOn
         Dim dEps As Double = 0.000000001 * (1 + Math.Abs(x) + Math.Abs(y))
         Dim pEnv As New Envelope(x - dEps, x + dEps, y - dEps, y + dEps)
         For Each s As Integer In pSegTree.Query(pEnv)
-            If New LineSegment(coord(pSegs(s)(0)), coord(pSegs(s)(1))).Distance(New Coordinate(x, y)) < dEps Then Return s
+            If New LineSegment(coord(pSegs(s)(0)), coord(pSegs(s)(1))).Distance(New Coordinate(x, y)) < dEps Then pOn.Add(s)
         Next
-        Return -1
+        Return pOn
+    End Function
+
+    ''' <summary>A new node at (x, y) on hard line s (none when s &lt; 0): z along the line, the line's id.</summary>
+    Private Function lineNode(ByVal s As Integer, ByVal x As Double, ByVal y As Double) As Integer
+        If s < 0 Then Return newNode(x, y, Double.NaN, 0)
+        Dim dF As Double = New LineSegment(coord(pSegs(s)(0)), coord(pSegs(s)(1))).ProjectionFactor(New Coordinate(x, y))
+        Return newNode(x, y, pNodes(pSegs(s)(0)).z + dF * (pNodes(pSegs(s)(1)).z - pNodes(pSegs(s)(0)).z), pNodeIds(pSegs(s)(0)))
     End Function
 
     ''' <summary>
     ''' Triangulates the nodes, keeping the hard lines as edges (NetTopologySuite's conforming
-    ''' Delaunay triangulation); nodes it adds on a hard line get z along that line. -1, or -2 when
-    ''' fewer than three nodes are not collinear.
+    ''' Delaunay triangulation); nodes it adds on a hard line get z along that line. An edge is hard
+    ''' when both its nodes lie on one hard line. A hard line that the hard edges do not fully cover
+    ''' is split at its middle and the nodes are triangulated again, at most 10 passes in all. -1, or
+    ''' -2 when fewer than three nodes are not collinear.
     ''' </summary>
-    Private Function triangulate(ByVal fRun As frmRun) As Integer
+    Private Function triangulate(ByVal fRun As frmRun, Optional ByVal iPass As Integer = 1) As Integer
         pTris.Clear()
         pNbrs.Clear()
         pTags.Clear()
@@ -217,13 +227,7 @@ Public Class clsTin
             Dim t(2) As Integer
             For i As Integer = 0 To 2
                 If Not pIndex.TryGetValue((c(i).X, c(i).Y), t(i)) Then
-                    Dim s As Integer = segAt(c(i).X, c(i).Y)
-                    Dim dZ As Double = Double.NaN
-                    If s >= 0 Then
-                        Dim dF As Double = New LineSegment(coord(pSegs(s)(0)), coord(pSegs(s)(1))).ProjectionFactor(c(i))
-                        dZ = pNodes(pSegs(s)(0)).z + dF * (pNodes(pSegs(s)(1)).z - pNodes(pSegs(s)(0)).z)
-                    End If
-                    t(i) = newNode(c(i).X, c(i).Y, dZ, If(s >= 0, pNodeIds(pSegs(s)(0)), 0))
+                    t(i) = lineNode(segsAt(c(i).X, c(i).Y).DefaultIfEmpty(-1).First(), c(i).X, c(i).Y)
                     pIndex((c(i).X, c(i).Y)) = t(i)
                 End If
             Next
@@ -235,17 +239,34 @@ Public Class clsTin
             Next
             pTris.Add(t)
         Next
+        Dim dCover(pSegs.Count - 1) As Double
         For k As Integer = 0 To pTris.Count - 1
             Dim pNb(2) As Integer
             For i As Integer = 0 To 2
                 Dim a As Integer = pTris(k)(i), b As Integer = pTris(k)((i + 1) Mod 3)
                 If Not pEdges.TryGetValue((b, a), pNb(i)) Then pNb(i) = -1
-                If (pNb(i) < 0 OrElse pNb(i) > k) AndAlso segAt((pNodes(a).x + pNodes(b).x) / 2, (pNodes(a).y + pNodes(b).y) / 2) >= 0 Then pHard.Add(edgeKey(a, b))
+                If pNb(i) >= 0 AndAlso pNb(i) < k Then Continue For
+                For Each s As Integer In segsAt(pNodes(a).x, pNodes(a).y).Intersect(segsAt(pNodes(b).x, pNodes(b).y))
+                    pHard.Add(edgeKey(a, b))
+                    dCover(s) += edgeLen(k, i)
+                Next
             Next
             pNbrs.Add(pNb)
             pTags.Add(0)
         Next
-        Return If(pTris.Count > 0, -1, -2)
+        Dim pShort As List(Of Integer) = Enumerable.Range(0, pSegs.Count).Where(Function(s) dCover(s) < coord(pSegs(s)(0)).Distance(coord(pSegs(s)(1))) * 0.999999999).ToList()
+        If pShort.Count = 0 OrElse iPass = 10 Then Return If(pTris.Count > 0, -1, -2)
+        For Each s As Integer In pShort
+            Dim x As Double = (pNodes(pSegs(s)(0)).x + pNodes(pSegs(s)(1)).x) / 2, y As Double = (pNodes(pSegs(s)(0)).y + pNodes(pSegs(s)(1)).y) / 2
+            Dim m As Integer
+            If Not pIndex.TryGetValue((x, y), m) Then
+                m = lineNode(s, x, y)
+                pIndex((x, y)) = m
+            End If
+            pSegs.Add({m, pSegs(s)(1)})
+            pSegs(s) = {pSegs(s)(0), m}
+        Next
+        Return triangulate(fRun, iPass + 1)
     End Function
 
     ''' <summary>Loads the file's vertices (hard lines unless sEnter is Nothing) and triangulates.</summary>
