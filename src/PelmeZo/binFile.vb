@@ -84,14 +84,18 @@ Friend Module binFile
         Return -1
     End Function
 
-    ''' <summary>The part with each arc (a centre of pType 1 or 2) replaced by points along it.</summary>
-    Friend Function straightPoints(ByVal pPart As List(Of clsTopPnt)) As List(Of clsTopPnt)
+    ''' <summary>
+    ''' The part walked forward or backward, each arc (a centre of pType 1 or 2) replaced by points
+    ''' along it, both ends included.
+    ''' </summary>
+    Friend Function straightPoints(ByVal pPart As List(Of clsTopPnt), ByVal bForward As Boolean) As List(Of clsTopPnt)
         Dim pOut As New List(Of clsTopPnt)
-        For i As Integer = 0 To pPart.Count - 1
-            If pPart(i).pType = 0 OrElse i = 0 OrElse i = pPart.Count - 1 Then
-                pOut.Add(pPart(i))
+        For j As Integer = 0 To pPart.Count - 1
+            Dim m As Integer = If(bForward, j, pPart.Count - 1 - j)
+            If pPart(m).pType <> 0 AndAlso m > 0 AndAlso m < pPart.Count - 1 Then
+                addArcPoints(pOut, pPart(m), pPart(m - 1), pPart(m + 1), bForward)
             Else
-                addArcPoints(pOut, pPart(i), pPart(i - 1), pPart(i + 1), True)
+                pOut.Add(pPart(m))
             End If
         Next
         Return pOut

@@ -133,7 +133,7 @@ Public Class clsTin
         For Each pRec As binRecord In recs
             Dim pRings As New List(Of Coordinate())
             For Each pPart As List(Of clsTopPnt) In pRec.parts
-                Dim pPts As List(Of clsTopPnt) = straightPoints(pPart)
+                Dim pPts As List(Of clsTopPnt) = straightPoints(pPart, True)
                 If bEven AndAlso pPts.Count > 1 Then
                     Dim dMean As Double = 0
                     For j As Integer = 1 To pPts.Count - 1

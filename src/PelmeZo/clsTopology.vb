@@ -60,21 +60,6 @@ Public Class clsTopology
         Return -1
     End Function
 
-    ''' <summary>The points of edge e walked forward or backward, arcs densified, both ends included.</summary>
-    Private Function walkPoints(ByVal e As Integer, ByVal bForward As Boolean) As List(Of clsTopPnt)
-        Dim p As List(Of clsTopPnt) = pEdges(e)
-        Dim pOut As New List(Of clsTopPnt)
-        For j As Integer = 0 To p.Count - 1
-            Dim m As Integer = If(bForward, j, p.Count - 1 - j)
-            If p(m).pType <> 0 AndAlso m > 0 AndAlso m < p.Count - 1 Then
-                addArcPoints(pOut, p(m), p(m - 1), p(m + 1), bForward)
-            Else
-                pOut.Add(p(m))
-            End If
-        Next
-        Return pOut
-    End Function
-
     ''' <summary>
     ''' Walks the faces of the graph; bounded (counter-clockwise) faces become polygons, and the
     ''' outer rings of other components lying inside them become their holes.
@@ -85,7 +70,7 @@ Public Class clsTopology
         Dim pWalk As New List(Of List(Of clsTopPnt))
         Dim pOut As New List(Of List(Of Integer))
         For h As Integer = 0 To 2 * pEdges.Count - 1
-            pWalk.Add(walkPoints(h \ 2, h Mod 2 = 0))
+            pWalk.Add(straightPoints(pEdges(h \ 2), h Mod 2 = 0))
         Next
         For n As Integer = 0 To pNodeCount - 1
             pOut.Add(New List(Of Integer))
