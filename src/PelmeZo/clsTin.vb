@@ -53,6 +53,15 @@ Public Class clsTin
         Return NetTopologySuite.Operation.Union.CascadedPolygonUnion.Union(pTriList.Select(Function(k) triPolygon(k)).ToList())
     End Function
 
+    ''' <summary>Each node's index by its x and y.</summary>
+    Private Function nodeIndex() As Dictionary(Of (Double, Double), Integer)
+        Dim pIndex As New Dictionary(Of (Double, Double), Integer)
+        For i As Integer = 0 To pNodes.Count - 1
+            pIndex((pNodes(i).x, pNodes(i).y)) = i
+        Next
+        Return pIndex
+    End Function
+
     Private Function nodeSites() As Geometry
         Return pFact.CreateMultiPointFromCoords(Enumerable.Range(0, pNodes.Count).Select(Function(i) coord(i)).ToArray())
     End Function
@@ -216,10 +225,7 @@ Public Class clsTin
             ' the union nodes the hard lines where they cross
             pBuilder.Constraints = pFact.CreateMultiLineString(pSegs.Select(Function(s) pFact.CreateLineString({coord(s(0)), coord(s(1))})).ToArray()).Union()
         End If
-        Dim pIndex As New Dictionary(Of (Double, Double), Integer)
-        For i As Integer = 0 To pNodes.Count - 1
-            pIndex((pNodes(i).x, pNodes(i).y)) = i
-        Next
+        Dim pIndex As Dictionary(Of (Double, Double), Integer) = nodeIndex()
         Dim pEdges As New Dictionary(Of (Integer, Integer), Integer)
         Dim pTriGeoms As Geometry = pBuilder.GetTriangles(pFact)
         For g As Integer = 0 To pTriGeoms.NumGeometries - 1
@@ -240,13 +246,14 @@ Public Class clsTin
             pTris.Add(t)
         Next
         Dim dCover(pSegs.Count - 1) As Double
+        Dim pLinesAt As List(Of List(Of Integer)) = pNodes.Select(Function(p) segsAt(p.x, p.y)).ToList()
         For k As Integer = 0 To pTris.Count - 1
             Dim pNb(2) As Integer
             For i As Integer = 0 To 2
                 Dim a As Integer = pTris(k)(i), b As Integer = pTris(k)((i + 1) Mod 3)
                 If Not pEdges.TryGetValue((b, a), pNb(i)) Then pNb(i) = -1
                 If pNb(i) >= 0 AndAlso pNb(i) < k Then Continue For
-                For Each s As Integer In segsAt(pNodes(a).x, pNodes(a).y).Intersect(segsAt(pNodes(b).x, pNodes(b).y))
+                For Each s As Integer In pLinesAt(a).Intersect(pLinesAt(b))
                     pHard.Add(edgeKey(a, b))
                     dCover(s) += edgeLen(k, i)
                 Next
@@ -551,10 +558,7 @@ Public Class clsTin
         pBuilder.SetSites(pSites)
         pBuilder.ClipEnvelope = pClip
         Dim pCells As Geometry = pBuilder.GetDiagram(pFact)
-        Dim pIndex As New Dictionary(Of (Double, Double), Integer)
-        For i As Integer = 0 To pNodes.Count - 1
-            pIndex((pNodes(i).x, pNodes(i).y)) = i
-        Next
+        Dim pIndex As Dictionary(Of (Double, Double), Integer) = nodeIndex()
         Dim recs As New List(Of binRecord)
         For g As Integer = 0 To pCells.NumGeometries - 1
             Dim c As Coordinate = pCells.GetGeometryN(g).UserData
