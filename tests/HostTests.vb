@@ -92,10 +92,13 @@ Public Class HostTests
         AssertBox(pMap.Redrawn(0), -0.1, -0.1, 1.1, 1.1)
         Assert.Equal(3, ET_SelectGraphicsByName(" ", C_Const_All, "SELECT"))
         Assert.Equal(3, ET_CountSelectedGraphics())
-        Assert.Equal(0, ET_SelectGraphicsByName("a", C_Const_Point, "UNSELECT"))
+        ' Only the marker named "a" is unselected; both lines stay selected.
+        Assert.Equal(2, ET_SelectGraphicsByName("a", C_Const_Point, "UNSELECT"))
+        Assert.Equal(2, ET_CountSelectedGraphics())
         AssertBox(pMap.Redrawn(2), -0.5, -0.3, 5.5, 3.3)
+        Assert.Equal(0, ET_SelectGraphicsByName("", C_Const_All, "UNSELECT"))
         Assert.Equal(0, ET_SelectGraphicsByName("", "POLYGON", "SELECT"))
-        Assert.Equal(3, pMap.Redrawn.Count)
+        Assert.Equal(4, pMap.Redrawn.Count)
     End Sub
 
     <Fact> Public Sub GroupsAndDeletesSelectedGraphics()
@@ -145,9 +148,9 @@ Public Class HostTests
                                     Next
                                 End Sub
         pTimer.Start()
-        ET_DrawPolylineGraphic(Nothing, "none")
+        ET_DrawText1(New Point With {.X = 1, .Y = 2}, "t", True, "none", Nothing, Nothing)
         pTimer.Dispose()
-        Assert.Equal({"Draw path graphic"}, sTitles)
+        Assert.Equal({"DrawText1"}, sTitles)
         Assert.Empty(pMap.Elements)
     End Sub
 End Class

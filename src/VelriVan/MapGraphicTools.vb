@@ -22,7 +22,7 @@ Module MapGraphicTools
             ' the document settings.
             Dim pLnSym As ESRI.ArcGIS.Display.ILineSymbol = ET_GetDefaultSymbol("LINE") ' Din Settings
 
-            Dim pEnv As ESRI.ArcGIS.Geometry.IEnvelope = pPl.Envelope
+            Dim pEnv As ESRI.ArcGIS.Geometry.IEnvelope = pPl?.Envelope
 
             Dim pActiveView As ESRI.ArcGIS.Carto.IActiveView = pMap
             Dim pGraphicsContainer As ESRI.ArcGIS.Carto.IGraphicsContainer = pMxDoc.FocusMap
@@ -66,7 +66,7 @@ Module MapGraphicTools
         Dim pScreendisplay As ESRI.ArcGIS.Display.IScreenDisplay
 
         Try
-            Dim pEnv As ESRI.ArcGIS.Geometry.IEnvelope = pPolygon.Envelope
+            Dim pEnv As ESRI.ArcGIS.Geometry.IEnvelope = pPolygon?.Envelope
 
             Dim pFillSym As ESRI.ArcGIS.Display.IFillSymbol = ET_GetDefaultSymbol("POLYGON")
 
@@ -645,9 +645,10 @@ Module MapGraphicTools
             If lGrCountExisting > 0 Then
                 pEnvExisting = pGraphicsContainerSelect.SelectionBounds(pScreen)
             End If
-            ' UNSELECT first clears the whole selection, so nothing is selected after the loop.
-            ' Any other option keeps the existing selection and adds the matches to it.
-            If sSelectOption = "UNSELECT" Then
+            ' UNSELECT with every type and no name clears the whole selection; with a type or a name
+            ' it unselects only the matches in the loop. Any other option keeps the existing
+            ' selection and adds the matches to it.
+            If sSelectOption = "UNSELECT" AndAlso sType = et_constants.C_Const_All AndAlso Len(Trim(sElName)) = 0 Then
                 pGraphicsContainerSelect.UnselectAllElements()
             End If
             Dim pGraphicsContainer As ESRI.ArcGIS.Carto.IGraphicsContainer = pMap
