@@ -11,6 +11,7 @@ Public Module Algorithms
             Dim by As Double = q.y - p2.y
             orientation = detSign(ax, ay, bx, by)
         Catch ex As Exception
+            Throw
         End Try
     End Function
 
@@ -255,6 +256,7 @@ Done: Return detSign
             addArcPoints = ptCounter
         Catch ex As Exception
             addArcPoints = 0
+            Throw
         End Try
     End Function
 End Module

@@ -86,6 +86,8 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Dialogs.CycleMsgBox(e.Message, "tiCreateESRITin", False)
+            fRun?.Dispose()
+            cTin?.release()
             tiCreateESRITin = 1000098
         End Try
     End Function
@@ -122,6 +124,8 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Dialogs.CycleMsgBox(e.Message, "tiCreatePolygonZTin", False)
+            fRun?.Dispose()
+            cTin?.release()
             tiCreatePolygonZTin = 1000098
         End Try
     End Function
@@ -142,14 +146,13 @@ Public Module runTIN
                 fRun.titleText = "POLYGON ZTIN WIZARD"
             End If
             cTin = New clsTin
-            ' A False result from reading the ESRI TIN returns 1000098 at once. No step runs on a
-            ' TIN that failed to load.
+            ' A False result from reading the ESRI TIN returns 1000098. No step runs on a TIN that
+            ' failed to load.
             bRet = cTin.TinFromEsriTin(sInTinFullName, fRun)
             If bRet = True Then
                 intReturn = cTin.createPolygonZtinfromObject(triFileName, fRun)
             Else
-                tiESRITin2PolygonZTin = 1000098
-                Exit Function
+                intReturn = 1000098
             End If
             If bP = True Then
                 'clean up
@@ -162,6 +165,8 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Dialogs.CycleMsgBox(e.Message, "tiESRITin2PolygonZTin", False)
+            fRun?.Dispose()
+            cTin?.release()
             tiESRITin2PolygonZTin = 1000098
         End Try
     End Function
@@ -197,6 +202,8 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Dialogs.CycleMsgBox(e.Message, "tiPolygonZTin2ESRITin", False)
+            fRun?.Dispose()
+            pTin?.release()
             tiPolygonZTin2ESRITin = 1000098
         End Try
     End Function
@@ -231,6 +238,8 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Dialogs.CycleMsgBox(e.Message, "tiCreateConcaveHull", False)
+            fRun?.Dispose()
+            cTin?.release()
             tiCreateConcaveHull = 1000098
         End Try
     End Function
@@ -273,6 +282,8 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Dialogs.CycleMsgBox(e.Message, "tiCreateClusterPolygons", False)
+            fRun?.Dispose()
+            cTin?.release()
             tiCreateClusterPolygons = 1000098
         End Try
     End Function
@@ -307,6 +318,8 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Dialogs.CycleMsgBox(e.Message, "tiCreateConcaveHull", False)
+            fRun?.Dispose()
+            cTin?.release()
             tiCreateThiessen = 1000098
         End Try
     End Function
@@ -344,6 +357,8 @@ Public Module runTIN
                 Exit Function
             Catch e As Exception
                 Dialogs.CycleMsgBox(e.Message, "tiAggregatePolygons", False)
+                fRun?.Dispose()
+                pTin?.release()
                 tiAggregatePolygons = 1000098
             End Try
         Finally
@@ -393,6 +408,8 @@ Public Module runTIN
                 Exit Function
             Catch e As Exception
                 Dialogs.CycleMsgBox(e.Message, "tiCreateCenterlines", False)
+                fRun?.Dispose()
+                pTin?.release()
                 tiCreateCenterlines = 1000098
             End Try
         Finally
@@ -437,6 +454,7 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Dialogs.CycleMsgBox(e.Message, "tiBuildPolygonsP", False)
+            fRun?.Dispose()
             tiBuildPolygonsP = 1000098
         End Try
     End Function
@@ -474,6 +492,8 @@ Public Module runTIN
                 Exit Function
             Catch e As Exception
                 Dialogs.CycleMsgBox(e.Message, "tiBuildPolygonsP", False)
+                fRun?.Dispose()
+                pTin?.release()
                 tiBuildPolygonsN = 1000098
             End Try
         Finally
@@ -514,6 +534,8 @@ Public Module runTIN
                 Exit Function
             Catch e As Exception
                 Dialogs.CycleMsgBox(e.Message, "tiAggregatePolygons", False)
+                fRun?.Dispose()
+                pTin?.release()
                 tiCleanPolygonGaps = 1000098
             End Try
         Finally
@@ -568,7 +590,7 @@ Public Module runTIN
             Else
                 Call Dialogs.CycleMsgBox("Unable to Modify z-values using original nodes", "tiModifyESRITin.vb", False)
             End If
-            'clean up (if an error is raised, the clean-up has to be done else where)
+            'clean up (if an error is raised, the Catch does it)
             If bP = True Then
                 fRun.Close()
                 fRun.Dispose()
@@ -579,6 +601,8 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Call Dialogs.CycleMsgBox(e.Message, "tiModifyESRITin.vb", False)
+            fRun?.Dispose()
+            cTin?.release()
             tiModifyESRITin = 1000098
         End Try
     End Function
@@ -629,6 +653,8 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Dialogs.CycleMsgBox(e.Message, "tiModifyPolygonZTin.vb", False)
+            fRun?.Dispose()
+            cTin?.release()
             tiModifyPolygonZTin = 1000098
         End Try
     End Function
@@ -656,8 +682,7 @@ Public Module runTIN
             If bRet = True Then
                 intReturn = cTin.ExtractNodes(outFileName, bPk, bSk, fRun)
             Else
-                tiNodesFromESRITin = 1000098
-                Exit Function
+                intReturn = 1000098
             End If
             If bP = True Then
                 'clean up
@@ -670,6 +695,8 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Call Dialogs.CycleMsgBox(e.Message, "tiESRITin2PolygonZTin", False)
+            fRun?.Dispose()
+            cTin?.release()
             tiNodesFromESRITin = 1000098
         End Try
     End Function
@@ -697,8 +724,7 @@ Public Module runTIN
             If intReturn < 0 Then
                 intReturn = cTin.ExtractNodes(outFileName, bPk, bSk, fRun)
             Else
-                tiNodesFromPolygonZTin = 1000098
-                Exit Function
+                intReturn = 1000098
             End If
             If bP = True Then
                 'clean up
@@ -711,6 +737,8 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Dialogs.CycleMsgBox(e.Message, "tiNodesFromPolygonZTin.vb", False)
+            fRun?.Dispose()
+            cTin?.release()
             tiNodesFromPolygonZTin = 1000098
         End Try
     End Function
@@ -736,8 +764,7 @@ Public Module runTIN
             If bRet = True Then
                 intReturn = cTin.ExtractNodes(outFileName, bPk, bNoFlat, fRun)
             Else
-                tiPeaksAndSinksFromESRITin = 1000098
-                Exit Function
+                intReturn = 1000098
             End If
             If bP = True Then
                 'clean up
@@ -750,6 +777,8 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Dialogs.CycleMsgBox(e.Message, "tiESRITin2PolygonZTin", False)
+            fRun?.Dispose()
+            cTin?.release()
             tiPeaksAndSinksFromESRITin = 1000098
         End Try
     End Function
@@ -776,8 +805,7 @@ Public Module runTIN
             If intReturn < 0 Then
                 intReturn = cTin.ExtractNodes(outFileName, bPk, bNoFlat, fRun)
             Else
-                tiPeaksAndSinksFromPolygonZTin = 1000098
-                Exit Function
+                intReturn = 1000098
             End If
             If bP = True Then
                 'clean up
@@ -790,6 +818,8 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Dialogs.CycleMsgBox(e.Message, "tiESRITin2PolygonZTin", False)
+            fRun?.Dispose()
+            cTin?.release()
             tiPeaksAndSinksFromPolygonZTin = 1000098
         End Try
     End Function
@@ -814,8 +844,7 @@ Public Module runTIN
                 ' The caller's sOption is passed through unchanged to ExtractEdges.
                 intReturn = cTin.ExtractEdges(outFileName, sOption, fRun)
             Else
-                tiEdgesFromESRITin = 1000098
-                Exit Function
+                intReturn = 1000098
             End If
             If bP = True Then
                 'clean up
@@ -828,6 +857,8 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Dialogs.CycleMsgBox(e.Message, "tiESRITin2PolygonZTin", False)
+            fRun?.Dispose()
+            cTin?.release()
             tiEdgesFromESRITin = 1000098
         End Try
     End Function
@@ -849,15 +880,14 @@ Public Module runTIN
             End If
             cTin = New clsTin
             intReturn = cTin.makeTinfromBinary(binFileName, dFuzzy, fRun)
-            ' Any non-negative build result is replaced by 1000098 and the function exits at once.
+            ' Any non-negative build result is replaced by 1000098 and nothing is extracted.
             If intReturn < 0 Then
                 ' The polygon ZTin path always extracts with the fixed option "EDGES". No caller
                 ' choice reaches ExtractEdges here.
                 sOpt = "EDGES"
                 intReturn = cTin.ExtractEdges(outFileName, sOpt, fRun)
             Else
-                tiEdgesFromPolygonZTin = 1000098
-                Exit Function
+                intReturn = 1000098
             End If
             If bP = True Then
                 'clean up
@@ -870,6 +900,8 @@ Public Module runTIN
             Exit Function
         Catch e As Exception
             Dialogs.CycleMsgBox(e.Message, "tiEdgesFromPolygonZTin.vb", False)
+            fRun?.Dispose()
+            cTin?.release()
             tiEdgesFromPolygonZTin = 1000098
         End Try
     End Function
