@@ -1,7 +1,7 @@
 ' The host application, set by the add-in's extension at start.
 Namespace VelriVan
 Module AppHost
-    Friend ej As ESRI.ArcGIS.Framework.IApplication
+    Friend Application As ESRI.ArcGIS.Framework.IApplication
 End Module
 
 Public Class AddinExtension
@@ -14,11 +14,11 @@ Public Class AddinExtension
     End Property
 
     Public Sub Startup(ByRef initializationData As Object) Implements ESRI.ArcGIS.esriSystem.IExtension.Startup
-        AppHost.ej = initializationData
+        AppHost.Application = initializationData
     End Sub
 
     Public Sub Shutdown() Implements ESRI.ArcGIS.esriSystem.IExtension.Shutdown
-        AppHost.ej = Nothing
+        AppHost.Application = Nothing
     End Sub
 End Class
 End Namespace

@@ -1,6 +1,6 @@
 Namespace VelriVan
 ''' <summary>
-''' All helpers here read the document from AppHost.ej. Errors are shown in a dialog and not
+''' All helpers here read the document from AppHost.Application. Errors are shown in a dialog and not
 ''' rethrown, so functions return False, 0 or Nothing instead of throwing.
 ''' </summary>
 Module MapGraphicTools
@@ -8,7 +8,7 @@ Module MapGraphicTools
     ''' <summary>Draws graphic elements of a polyline on the screen.</summary>
     ''' <remarks></remarks>
     Public Sub ET_DrawPolylineGraphic(ByVal pPl As ESRI.ArcGIS.Geometry.IPolyline, Optional ByVal sName As String = "")
-        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.ej
+        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.Application
         Dim pEl As ESRI.ArcGIS.Carto.IElement
         Dim pElProp As ESRI.ArcGIS.Carto.IElementProperties
 
@@ -43,9 +43,9 @@ Module MapGraphicTools
 
         Catch ex As Exception
             ' The error is only shown, so the caller gets no sign that the line was not drawn.
-            Dialogs.nc(ex.Message & WindowApi.zi(), "Draw path graphic", False)
+            Dialogs.CycleMsgBox(ex.Message & WindowApi.VersionText(), "Draw path graphic", False)
         Finally
-            WindowApi.zy(pMxDoc)
+            WindowApi.ReleaseComObject(pMxDoc)
             pScreendisplay = Nothing
             pEl = Nothing
             pLnEl = Nothing
@@ -56,7 +56,7 @@ Module MapGraphicTools
     ''' <summary>Draws graphic elements of a polygon on the screen.</summary>
     ''' <remarks></remarks>
     Public Sub ET_DrawPolygonGraphic(ByVal pPolygon As ESRI.ArcGIS.Geometry.IPolygon, Optional ByVal sName As String = "")
-        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.ej
+        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.Application
         Dim pEl As ESRI.ArcGIS.Carto.IElement
         Dim pElProp As ESRI.ArcGIS.Carto.IElementProperties
 
@@ -88,9 +88,9 @@ Module MapGraphicTools
             End If
 
         Catch ex As Exception
-            Dialogs.nc(ex.Message & WindowApi.zi(), "Draw poygon graphic", False)
+            Dialogs.CycleMsgBox(ex.Message & WindowApi.VersionText(), "Draw poygon graphic", False)
         Finally
-            WindowApi.zy(pMxDoc)
+            WindowApi.ReleaseComObject(pMxDoc)
             pScreendisplay = Nothing
             pEl = Nothing
             pFillShpEl = Nothing
@@ -102,7 +102,7 @@ Module MapGraphicTools
     ''' <remarks></remarks>
     Public Sub ET_DrawPoint(ByVal pPoint As ESRI.ArcGIS.Geometry.IPoint, Optional ByVal sName As String = "")
         Dim pActiveView As ESRI.ArcGIS.Carto.IActiveView
-        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.ej
+        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.Application
         Dim pGraphicsContainer As ESRI.ArcGIS.Carto.IGraphicsContainer
         Dim pEl As ESRI.ArcGIS.Carto.IElement
         Dim pElProp As ESRI.ArcGIS.Carto.IElementProperties
@@ -139,9 +139,9 @@ Module MapGraphicTools
             End If
 
         Catch ex As Exception
-            Dialogs.nc(ex.Message & WindowApi.zi(), "Draw point", False)
+            Dialogs.CycleMsgBox(ex.Message & WindowApi.VersionText(), "Draw point", False)
         Finally
-            WindowApi.zy(pMxDoc)
+            WindowApi.ReleaseComObject(pMxDoc)
             pActiveView = Nothing
             pScreendisplay = Nothing
             pRgbColor = Nothing
@@ -158,7 +158,7 @@ Module MapGraphicTools
     Public Sub ETN_DeleteGraphicElements(ByVal sElName As String, _
                                          ByVal bMap As Boolean, Optional ByVal bLast As Boolean = False)
 
-        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.ej
+        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.Application
         Dim pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument = pApp.Document
 
         Dim pActiveView As ESRI.ArcGIS.Carto.IActiveView
@@ -224,9 +224,9 @@ Module MapGraphicTools
             pActiveView.PartialRefresh(ESRI.ArcGIS.Carto.esriViewDrawPhase.esriViewGraphics, Nothing, pEnv)
 
         Catch ex As Exception
-            Dialogs.nc(ex.Message & WindowApi.zi(), "DeleteGraphicElements", False)
+            Dialogs.CycleMsgBox(ex.Message & WindowApi.VersionText(), "DeleteGraphicElements", False)
         Finally
-            WindowApi.zy(pMxDoc)
+            WindowApi.ReleaseComObject(pMxDoc)
             pActiveView = Nothing
             pGraphicsContainer = Nothing
             pElem = Nothing
@@ -240,7 +240,7 @@ Module MapGraphicTools
     Public Function ET_IsSuitableAll(ByVal sTyp As String) As Boolean
         Dim pUID As ESRI.ArcGIS.esriSystem.UID = New ESRI.ArcGIS.esriSystem.UID
         Dim bRes As Boolean = False
-        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.ej
+        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.Application
         Dim pEditor As ESRI.ArcGIS.Editor.IEditor
         Dim pEdLayers As ESRI.ArcGIS.Editor.IEditLayers
         Dim pFeatLayer As ESRI.ArcGIS.Carto.IFeatureLayer
@@ -264,7 +264,7 @@ Module MapGraphicTools
             End If
 
             ' An sTyp that matches no case leaves bRes False. The Selected cases need both the
-            ' shape type and a True result from WindowApi.zz for the feature class.
+            ' shape type and a True result from WindowApi.HasSelectedFeatures for the feature class.
             Select Case sTyp
                 Case et_constants.C_Const_Layer_Line
                     If pFeatCls.ShapeType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline Then
@@ -289,44 +289,44 @@ Module MapGraphicTools
                     bRes = True
                 Case et_constants.C_Const_Layer_Selected_Line
                     If pFeatCls.ShapeType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline Then
-                        If WindowApi.zz(pFeatCls) = True Then
+                        If WindowApi.HasSelectedFeatures(pFeatCls) = True Then
                             bRes = True
                         End If
                     End If
                 Case et_constants.C_Const_Layer_Selected_Polygon
                     If pFeatCls.ShapeType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon Then
-                        If WindowApi.zz(pFeatCls) = True Then
+                        If WindowApi.HasSelectedFeatures(pFeatCls) = True Then
                             bRes = True
                         End If
                     End If
                 Case et_constants.C_Const_Layer_Selected_Multi_Point
                     If pFeatCls.ShapeType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon Or _
                        pFeatCls.ShapeType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline Then
-                        If WindowApi.zz(pFeatCls) = True Then
+                        If WindowApi.HasSelectedFeatures(pFeatCls) = True Then
                             bRes = True
                         End If
                     End If
                 Case et_constants.C_Const_Layer_Multipoint
                     If pFeatCls.ShapeType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPoint Or _
                        pFeatCls.ShapeType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline Then
-                        If WindowApi.zz(pFeatCls) = True Then
+                        If WindowApi.HasSelectedFeatures(pFeatCls) = True Then
                             bRes = True
                         End If
                     End If
                 Case et_constants.C_Const_Layer_Selected_Point
                     If pFeatCls.ShapeType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPoint Then
-                        If WindowApi.zz(pFeatCls) = True Then
+                        If WindowApi.HasSelectedFeatures(pFeatCls) = True Then
                             bRes = True
                         End If
                     End If
                 Case et_constants.C_Const_Layer_Selected_Multi_Point_Line_Polygon
-                    If WindowApi.zz(pFeatCls) = True Then
+                    If WindowApi.HasSelectedFeatures(pFeatCls) = True Then
                         bRes = True
                     End If
             End Select
             Return bRes
         Catch ex As Exception
-            Dialogs.nc(ex.Message & WindowApi.zi(), "IsSuitableAll", False)
+            Dialogs.CycleMsgBox(ex.Message & WindowApi.VersionText(), "IsSuitableAll", False)
             Return False
         Finally
             pEditor = Nothing
@@ -344,7 +344,7 @@ Module MapGraphicTools
                             ByVal sName As String, _
                             ByVal pTextSymbol As ESRI.ArcGIS.Display.ITextSymbol, _
                             ByVal pGroupEl As ESRI.ArcGIS.Carto.IGroupElement)
-        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.ej
+        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.Application
 
         Dim pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument = pApp.Document
 
@@ -374,9 +374,9 @@ Module MapGraphicTools
             pGroupEl.AddElement(pElement)
 
         Catch ex As Exception
-            Dialogs.nc(ex.Message & WindowApi.zi(), "DrawText1", False)
+            Dialogs.CycleMsgBox(ex.Message & WindowApi.VersionText(), "DrawText1", False)
         Finally
-            WindowApi.zy(pMxDoc)
+            WindowApi.ReleaseComObject(pMxDoc)
             pActiveView = Nothing
             pGraphicsContainer = Nothing
         End Try
@@ -388,7 +388,7 @@ Module MapGraphicTools
     ''' </summary>
     Public Sub ET_GroupGraphicsByName(ByVal sElName As String, ByVal grNames As System.Collections.Generic.List(Of String), ByVal bMap As Boolean)
 
-        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.ej
+        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.Application
 
         Dim pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument = pApp.Document
 
@@ -443,9 +443,9 @@ Module MapGraphicTools
             pActiveView.PartialRefresh(ESRI.ArcGIS.Carto.esriViewDrawPhase.esriViewGraphics, Nothing, pEnv)
 
         Catch ex As Exception
-            Dialogs.nc(ex.Message & WindowApi.zi(), "Ransect line", False)
+            Dialogs.CycleMsgBox(ex.Message & WindowApi.VersionText(), "Ransect line", False)
         Finally
-            WindowApi.zy(pMxDoc)
+            WindowApi.ReleaseComObject(pMxDoc)
             pActiveView = Nothing
             pGraphicsContainer = Nothing
             pElem = Nothing
@@ -460,7 +460,7 @@ Module MapGraphicTools
     ''' <remarks></remarks>
     Public Function ET_GetDefaultSymbol(ByVal sType As String) As ESRI.ArcGIS.Display.ISymbol
         Dim pSymb As ESRI.ArcGIS.Display.ISymbol = Nothing
-        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.ej
+        Dim pApp As ESRI.ArcGIS.Framework.IApplication = AppHost.Application
         Dim pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument = pApp.Document
 
         Try
@@ -480,7 +480,7 @@ Module MapGraphicTools
             Return pSymb
 
         Catch ex As Exception
-            Dialogs.nc(ex.Message & WindowApi.zi(), "GetDefaultSymbol", False)
+            Dialogs.CycleMsgBox(ex.Message & WindowApi.VersionText(), "GetDefaultSymbol", False)
             Return Nothing
         Finally
             pMxDoc = Nothing
@@ -492,7 +492,7 @@ Module MapGraphicTools
     ''' nothing is selected or an error occurs.
     ''' </summary>
     Public Function ET_GroupSelectedGraphics() As Boolean
-        Dim pApplication As ESRI.ArcGIS.Framework.IApplication = AppHost.ej
+        Dim pApplication As ESRI.ArcGIS.Framework.IApplication = AppHost.Application
         Dim pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument = pApplication.Document
         Dim pMap As ESRI.ArcGIS.Carto.IMap = pMxDoc.FocusMap
 
@@ -549,11 +549,11 @@ Module MapGraphicTools
             ET_GroupSelectedGraphics = True
 
         Catch ex As Exception
-            Dialogs.nc(ex.Message & WindowApi.zi(), "GroupSelectedGraphics", False)
+            Dialogs.CycleMsgBox(ex.Message & WindowApi.VersionText(), "GroupSelectedGraphics", False)
             Return False
         Finally
-            WindowApi.zy(pMxDoc)
-            WindowApi.zy(pMap)
+            WindowApi.ReleaseComObject(pMxDoc)
+            WindowApi.ReleaseComObject(pMap)
             pActiveView = Nothing
             pScreen = Nothing
             pGraphicsContainerSelect = Nothing
@@ -568,7 +568,7 @@ Module MapGraphicTools
     ''' nothing is selected or an error occurs.
     ''' </summary>
     Public Function ET_DeleteSelectedGraphics() As Boolean
-        Dim pApplication As ESRI.ArcGIS.Framework.IApplication = AppHost.ej
+        Dim pApplication As ESRI.ArcGIS.Framework.IApplication = AppHost.Application
         Dim pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument = pApplication.Document
         Dim pMap As ESRI.ArcGIS.Carto.IMap = pMxDoc.FocusMap
 
@@ -608,11 +608,11 @@ Module MapGraphicTools
             pActiveView.Refresh()
             ET_DeleteSelectedGraphics = True
         Catch ex As Exception
-            Dialogs.nc(ex.Message & WindowApi.zi(), "DeleteSelectedGraphics", False)
+            Dialogs.CycleMsgBox(ex.Message & WindowApi.VersionText(), "DeleteSelectedGraphics", False)
             Return False
         Finally
-            WindowApi.zy(pMxDoc)
-            WindowApi.zy(pMap)
+            WindowApi.ReleaseComObject(pMxDoc)
+            WindowApi.ReleaseComObject(pMap)
             pActiveView = Nothing
             pScreen = Nothing
             pGraphicsContainerSelect = Nothing
@@ -626,7 +626,7 @@ Module MapGraphicTools
     ''' <param name="sElName">Name of graphic elements to be (un-)selected.</param>
     ''' <returns>Number of selected elements.</returns>
     Public Function ET_SelectGraphicsByName(ByVal sElName As String, ByVal sType As String, ByVal sSelectOption As String) As Long
-        Dim pApplication As ESRI.ArcGIS.Framework.IApplication = AppHost.ej
+        Dim pApplication As ESRI.ArcGIS.Framework.IApplication = AppHost.Application
         Dim pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument = pApplication.Document
         Dim pMap As ESRI.ArcGIS.Carto.IMap = pMxDoc.FocusMap
         Dim pEnvNew As ESRI.ArcGIS.Geometry.IEnvelope = New ESRI.ArcGIS.Geometry.Envelope
@@ -749,11 +749,11 @@ Module MapGraphicTools
             ET_SelectGraphicsByName = lGrCount
 
         Catch ex As Exception
-            Dialogs.nc(ex.Message & WindowApi.zi(), "SelectGraphicsByName", False)
+            Dialogs.CycleMsgBox(ex.Message & WindowApi.VersionText(), "SelectGraphicsByName", False)
             Return 0
         Finally
-            WindowApi.zy(pMxDoc)
-            WindowApi.zy(pMap)
+            WindowApi.ReleaseComObject(pMxDoc)
+            WindowApi.ReleaseComObject(pMap)
             pActiveView = Nothing
             pScreen = Nothing
         End Try
@@ -764,7 +764,7 @@ Module MapGraphicTools
     ''' yields 0, so 0 does not prove the selection is empty.
     ''' </summary>
     Public Function ET_CountSelectedGraphics() As Long
-        Dim pApplication As ESRI.ArcGIS.Framework.IApplication = AppHost.ej
+        Dim pApplication As ESRI.ArcGIS.Framework.IApplication = AppHost.Application
         Dim pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument = pApplication.Document
         Dim pMap As ESRI.ArcGIS.Carto.IMap = pMxDoc.FocusMap
 
@@ -773,11 +773,11 @@ Module MapGraphicTools
             Dim lResCount As Long = pGraphicsContainerSelect.ElementSelectionCount
             ET_CountSelectedGraphics = lResCount
         Catch ex As Exception
-            Dialogs.nc(ex.Message & WindowApi.zi(), "CountSelectedGraphics", False)
+            Dialogs.CycleMsgBox(ex.Message & WindowApi.VersionText(), "CountSelectedGraphics", False)
             Return 0
         Finally
-            WindowApi.zy(pMxDoc)
-            WindowApi.zy(pMap)
+            WindowApi.ReleaseComObject(pMxDoc)
+            WindowApi.ReleaseComObject(pMap)
         End Try
 
     End Function

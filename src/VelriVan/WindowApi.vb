@@ -3,17 +3,17 @@ Namespace VelriVan
 Module WindowApi
     Friend Declare Function GetWindowRect Lib "user32.dll" (ByVal hwnd As Integer, ByRef lpRect As ScreenRectangle) As Integer
 
-    Friend Function zi() As String
+    Friend Function VersionText() As String
         Return vbCrLf & ApplicationName & " " & ProductVersion
     End Function
 
-    Friend Sub zy(ByVal o As Object)
+    Friend Sub ReleaseComObject(ByVal o As Object)
         If o IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(o) Then Runtime.InteropServices.Marshal.ReleaseComObject(o)
     End Sub
 
-    Friend Function zz(ByVal pFeatCls As ESRI.ArcGIS.Geodatabase.IFeatureClass) As Boolean
+    Friend Function HasSelectedFeatures(ByVal pFeatCls As ESRI.ArcGIS.Geodatabase.IFeatureClass) As Boolean
         Try
-            Dim pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument = AppHost.ej.Document
+            Dim pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument = AppHost.Application.Document
             Dim pMap As ESRI.ArcGIS.Carto.IMap = pMxDoc.FocusMap
             For i As Integer = 0 To pMap.LayerCount - 1
                 Dim pFeatLayer = TryCast(pMap.Layer(i), ESRI.ArcGIS.Carto.IFeatureLayer)
@@ -23,7 +23,7 @@ Module WindowApi
                 End If
             Next
         Catch ex As Exception
-            Dialogs.CycleMsgBox(ex.Message & zi(), "zz", False)
+            Dialogs.CycleMsgBox(ex.Message & VersionText(), "HasSelectedFeatures", False)
         End Try
         Return False
     End Function
