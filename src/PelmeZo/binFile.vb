@@ -28,7 +28,7 @@ Friend Module binFile
     End Function
 
     ''' <summary>Reports a step through fRun when there is one.</summary>
-    Friend Sub rep(ByVal fRun As frmRun, ByVal sStep As String, ByVal iValue As Integer)
+    Friend Sub report(ByVal fRun As frmRun, ByVal sStep As String, ByVal iValue As Integer)
         If fRun IsNot Nothing Then fRun.showStep(sStep, iValue)
     End Sub
 

@@ -135,7 +135,7 @@ Public Class clsTin
     Private Function loadBinary(ByVal sFile As String, ByVal dFuzzy As Double, ByVal bBreak As Boolean, ByVal bUseZ As Boolean, ByVal iShape As Integer, ByVal bEven As Boolean, ByVal sMethod As String, ByVal fRun As frmRun) As Integer
         Dim recs As New List(Of binRecord)
         Dim iType As Integer
-        rep(fRun, "Reading " & System.IO.Path.GetFileName(sFile), 10)
+        report(fRun, "Reading " & System.IO.Path.GetFileName(sFile), 10)
         Dim iRet As Integer = readBinary(sFile, sMethod, iShape, iType, recs)
         If iRet <> -1 Then Return iRet
         setFuzzy(dFuzzy)
@@ -213,7 +213,7 @@ Public Class clsTin
             End If
         Next
         If bFlat Then Return -2
-        rep(fRun, "Triangulating " & pNodes.Count & " nodes", 40)
+        report(fRun, "Triangulating " & pNodes.Count & " nodes", 40)
         Dim pBuilder As New NetTopologySuite.Triangulate.ConformingDelaunayTriangulationBuilder()
         pBuilder.SetSites(nodeSites())
         pSegTree = Nothing
@@ -336,7 +336,7 @@ Public Class clsTin
     ''' <summary>Writes the nodes (ids as tag values) and the hard lines as an ESRI TIN.</summary>
     Public Function writeTin(ByVal sTinName As String, ByVal fRun As frmRun) As Integer
         If pNodes.Count = 0 Then Return failWith("The TIN has no nodes", "writeTin", E_NothingToWrite)
-        rep(fRun, "Writing the ESRI TIN", 90)
+        report(fRun, "Writing the ESRI TIN", 90)
         Try
             Dim pTinEdit As ESRI.ArcGIS.Geodatabase.ITinEdit = New ESRI.ArcGIS.Geodatabase.Tin
             pTinEdit.InitNew(New ESRI.ArcGIS.Geometry.Envelope)
@@ -367,7 +367,7 @@ Public Class clsTin
 
     ''' <summary>Rebuilds the TIN from an ESRI TIN's nodes (tag values as ids) and hard edges.</summary>
     Public Function TinFromEsriTin(ByVal sTinName As String, ByVal fRun As frmRun) As Boolean
-        rep(fRun, "Reading the ESRI TIN", 10)
+        report(fRun, "Reading the ESRI TIN", 10)
         Dim pTin As ESRI.ArcGIS.Geodatabase.ITin = New ESRI.ArcGIS.Geodatabase.Tin
         Try
             pTin.Init(sTinName)
@@ -394,7 +394,7 @@ Public Class clsTin
         Dim iRet As Integer = loadBinary(sFile, dFuzzy, True, True, 5, sConstraint = C_Edge, "makeConstrainedTinfromBinary", fRun)
         If iRet = -1 Then iRet = triangulate(fRun)
         If iRet <> -1 Then Return iRet
-        rep(fRun, "Tagging triangles", 60)
+        report(fRun, "Tagging triangles", 60)
         For k As Integer = 0 To pTris.Count - 1
             Dim t As Integer() = pTris(k)
             Dim c As New Coordinate((pNodes(t(0)).x + pNodes(t(1)).x + pNodes(t(2)).x) / 3, (pNodes(t(0)).y + pNodes(t(1)).y + pNodes(t(2)).y) / 3)
@@ -417,7 +417,7 @@ Public Class clsTin
 
     ''' <summary>One polygon with z per triangle, id 1..n.</summary>
     Public Function createPolygonZtinfromObject(ByVal sOut As String, ByVal fRun As frmRun) As Integer
-        rep(fRun, "Writing triangles", 80)
+        report(fRun, "Writing triangles", 80)
         Dim recs As New List(Of binRecord)
         For Each t As Integer() In pTris
             Dim pRec As New binRecord(recs.Count + 1, 0)
@@ -432,7 +432,7 @@ Public Class clsTin
     ''' and sinks (tag 2); bNoFlat demands that every neighbour is strictly lower (higher).
     ''' </summary>
     Public Function ExtractNodes(ByVal sOut As String, ByVal bPeaksSinks As Boolean, ByVal bNoFlat As Boolean, ByVal fRun As frmRun) As Integer
-        rep(fRun, "Extracting nodes", 80)
+        report(fRun, "Extracting nodes", 80)
         Dim pNb As List(Of HashSet(Of Integer)) = Enumerable.Range(0, pNodes.Count).Select(Function(i) New HashSet(Of Integer)).ToList()
         For Each t As Integer() In pTris
             For i As Integer = 0 To 2
@@ -465,7 +465,7 @@ Public Class clsTin
     ''' <summary>Two-point lines with z, tag 1 for hard edges: "EDGES" every edge, "HARD" hard ones.</summary>
     Public Function ExtractEdges(ByVal sOut As String, ByVal sOption As String, ByVal fRun As frmRun) As Integer
         If sOption <> "EDGES" AndAlso sOption <> "HARD" Then Return failWith("Unknown option " & sOption, "ExtractEdges", E_UnknownOption)
-        rep(fRun, "Extracting edges", 80)
+        report(fRun, "Extracting edges", 80)
         Dim recs As New List(Of binRecord)
         For Each e As (k As Integer, i As Integer) In uniqueEdges()
             Dim bHard As Boolean = isHard(e.k, e.i)
@@ -482,7 +482,7 @@ Public Class clsTin
     ''' edge is longer than dDist and its third node is not on the boundary; writes the rest's union.
     ''' </summary>
     Public Function createConcaveHull(ByVal dDist As Double, ByVal sOut As String, ByVal fRun As frmRun) As Integer
-        rep(fRun, "Creating the concave hull", 60)
+        report(fRun, "Creating the concave hull", 60)
         Dim bAlive As Boolean() = Enumerable.Repeat(True, pTris.Count).ToArray()
         Dim bOnBoundary(pNodes.Count - 1) As Boolean
         ' the longest boundary edge first: key = minus its length, value = 3 * triangle + edge
@@ -540,7 +540,7 @@ Public Class clsTin
 
     ''' <summary>Triangles whose edges are all at most dDist, grouped across shared edges: a polygon each.</summary>
     Public Function createClusterPolygons(ByVal dDist As Double, ByVal sOut As String, ByVal bHoles As Boolean, ByVal fRun As frmRun) As Integer
-        rep(fRun, "Creating cluster polygons", 60)
+        report(fRun, "Creating cluster polygons", 60)
         Dim recs As New List(Of binRecord)
         For Each pGroup As List(Of Integer) In groupsOf(Function(k, i) edgeLen(k, 0) <= dDist AndAlso edgeLen(k, 1) <= dDist AndAlso edgeLen(k, 2) <= dDist)
             addPolygons(recs, unionOf(pGroup), 0, bHoles)
@@ -550,7 +550,7 @@ Public Class clsTin
 
     ''' <summary>A Voronoi cell per node, clipped to the nodes' envelope grown by dBufferDist; id = the node's id.</summary>
     Public Function createThiessen(ByVal sOut As String, ByVal dBufferDist As Double, ByVal fRun As frmRun) As Integer
-        rep(fRun, "Creating Thiessen polygons", 60)
+        report(fRun, "Creating Thiessen polygons", 60)
         Dim pSites As Geometry = nodeSites()
         Dim pClip As Envelope = pSites.EnvelopeInternal.Copy()
         pClip.ExpandBy(dBufferDist)
@@ -579,7 +579,7 @@ Public Class clsTin
 
     ''' <summary>Union of the polygons and of the triangles outside them whose gap is no more than dAggTol.</summary>
     Public Function aggregatePolygons(ByVal sOut As String, ByVal dAggTol As Double, ByVal fRun As frmRun) As Integer
-        rep(fRun, "Aggregating polygons", 70)
+        report(fRun, "Aggregating polygons", 70)
         Dim recs As New List(Of binRecord)
         addPolygons(recs, unionOf(Enumerable.Range(0, pTris.Count).Where(Function(k) pTags(k) > 0 OrElse triGap(k) <= dAggTol)), 0, True)
         Return writeBinary(sOut, "aggregatePolygons", 5, recs)
@@ -590,7 +590,7 @@ Public Class clsTin
     ''' polygon across their longest shared edge until none is left; writes the polygons, ids kept.
     ''' </summary>
     Public Function cleanPolygonGaps(ByVal sOut As String, ByVal fRun As frmRun) As Integer
-        rep(fRun, "Cleaning gaps", 70)
+        report(fRun, "Cleaning gaps", 70)
         Dim pGaps As New List(Of Integer)
         For Each pGroup As List(Of Integer) In groupsOf(Function(k, i) pTags(k) = 0)
             If Not pGroup.Any(Function(k) pNbrs(k).Contains(-1)) Then pGaps.AddRange(pGroup)
@@ -637,7 +637,7 @@ Public Class clsTin
     ''' centroid), keeping the pieces whose width (the edge's length) lies in [dMin, dMax].
     ''' </summary>
     Public Function createCenterLines(ByVal sOut As String, ByVal dMin As Double, ByVal dMax As Double, ByVal fRun As frmRun) As Integer
-        rep(fRun, "Creating centerlines", 70)
+        report(fRun, "Creating centerlines", 70)
         Dim pPieces As New Dictionary(Of Integer, List(Of Geometry))
         For k As Integer = 0 To pTris.Count - 1
             If pTags(k) = 0 Then Continue For
@@ -661,7 +661,7 @@ Public Class clsTin
     ''' the polygon; keeps the pieces whose width (twice the circumradius) lies in [dMin, dMax].
     ''' </summary>
     Public Function createMedialAxes(ByVal sOut As String, ByVal dMin As Double, ByVal dMax As Double, ByVal fRun As frmRun) As Integer
-        rep(fRun, "Creating medial axes", 70)
+        report(fRun, "Creating medial axes", 70)
         Dim pPieces As New Dictionary(Of Integer, List(Of Geometry))
         Dim pAreas As New Dictionary(Of Integer, Geometry)
         For k As Integer = 0 To pTris.Count - 1
@@ -691,7 +691,7 @@ Public Class clsTin
     ''' across such an edge is open and dropped; each closed group is a polygon, id 1..n.
     ''' </summary>
     Public Function createPolygonsfromObject(ByVal sOut As String, ByVal fRun As frmRun) As Integer
-        rep(fRun, "Creating polygons", 70)
+        report(fRun, "Creating polygons", 70)
         Dim recs As New List(Of binRecord)
         Dim bSoft As Func(Of Integer, Integer, Boolean) = Function(k, i) i < 0 OrElse Not isHard(k, i)
         For Each pGroup As List(Of Integer) In groupsOf(bSoft)

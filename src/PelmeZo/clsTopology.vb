@@ -15,7 +15,7 @@ Public Class clsTopology
     Public Function createTopology(ByVal sFile As String, ByVal fRun As frmRun) As Integer
         Dim recs As New List(Of binRecord)
         Dim iType As Integer
-        rep(fRun, "Reading " & System.IO.Path.GetFileName(sFile), 10)
+        report(fRun, "Reading " & System.IO.Path.GetFileName(sFile), 10)
         Dim iRet As Integer = readBinary(sFile, "createTopology", 3, iType, recs)
         If iRet <> -1 Then Return iRet
         Dim pNodes As New Dictionary(Of (Double, Double), Integer)
@@ -39,7 +39,7 @@ Public Class clsTopology
 
     ''' <summary>Drops edges with a node of degree 1 until none is left.</summary>
     Public Function removeDangles(ByVal fRun As frmRun) As Integer
-        rep(fRun, "Removing dangles", 30)
+        report(fRun, "Removing dangles", 30)
         Dim iDegree(pNodeCount - 1) As Integer
         For e As Integer = 0 To pEdges.Count - 1
             iDegree(pEnds(e)(0)) += 1
@@ -65,7 +65,7 @@ Public Class clsTopology
     ''' outer rings of other components lying inside them become their holes.
     ''' </summary>
     Public Function constructPolygons(ByVal fRun As frmRun) As Integer
-        rep(fRun, "Constructing polygons", 60)
+        report(fRun, "Constructing polygons", 60)
         ' half-edge h: edge h \ 2, forward when h is even
         Dim pWalk As New List(Of List(Of clsTopPnt))
         Dim pOut As New List(Of List(Of Integer))
@@ -134,7 +134,7 @@ Public Class clsTopology
 
     ''' <summary>Writes the polygons, id 1..n.</summary>
     Public Function createPolygons(ByVal sOut As String, ByVal fRun As frmRun) As Integer
-        rep(fRun, "Writing polygons", 90)
+        report(fRun, "Writing polygons", 90)
         Return writeBinary(sOut, "createPolygons", 5, pRecs)
     End Function
 End Class
