@@ -188,7 +188,6 @@ Done: Return detSign
     ''' rising angle, 2 with falling angle; any other value adds nothing.
     ''' </summary>
     Public Function addArcPoints(ByRef ringPointList As List(Of clsTopPnt), ByRef cenPnt As clsTopPnt, ByRef startPnt As clsTopPnt, ByRef endPnt As clsTopPnt, ByVal bEdgeDirection As Boolean) As Integer
-        Dim pi As Double = 4 * System.Math.Atan(1)
         Dim ptCounter As Integer = 0
         Try
             Dim dx As Double = cenPnt.x - startPnt.x
@@ -199,7 +198,7 @@ Done: Return detSign
                     Dim th1 As Double = System.Math.Atan2(startPnt.y - cenPnt.y, startPnt.x - cenPnt.x)
                     Dim th2 As Double = System.Math.Atan2(endPnt.y - cenPnt.y, endPnt.x - cenPnt.x)
                     ' Adding 2π keeps the sweep positive; equal angles give a full circle.
-                    If th2 <= th1 Then th2 += 2 * pi
+                    If th2 <= th1 Then th2 += 2 * System.Math.PI
                     ' Example: a quarter circle spans 1.5708 rad, so num = 78 and points 1 to 76
                     ' are added, the last about 0.05 rad short of the end. Sweeps under 0.06 rad
                     ' add no points.
@@ -214,7 +213,7 @@ Done: Return detSign
                 ElseIf cenPnt.pType = 2 Then
                     Dim th1 As Double = System.Math.Atan2(startPnt.y - cenPnt.y, startPnt.x - cenPnt.x)
                     Dim th2 As Double = System.Math.Atan2(endPnt.y - cenPnt.y, endPnt.x - cenPnt.x)
-                    If th1 <= th2 Then th1 += 2 * pi
+                    If th1 <= th2 Then th1 += 2 * System.Math.PI
                     Dim num As Integer = System.Math.Floor((th1 - th2) / 0.02)
                     For i As Integer = 1 To num - 2
                         Dim th As Double = th1 - i * 0.02
@@ -228,7 +227,7 @@ Done: Return detSign
                 If cenPnt.pType = 1 Then
                     Dim th1 As Double = System.Math.Atan2(startPnt.y - cenPnt.y, startPnt.x - cenPnt.x)
                     Dim th2 As Double = System.Math.Atan2(endPnt.y - cenPnt.y, endPnt.x - cenPnt.x)
-                    If th2 <= th1 Then th2 += 2 * pi
+                    If th2 <= th1 Then th2 += 2 * System.Math.PI
                     Dim num As Integer = System.Math.Floor((th2 - th1) / 0.02)
                     For i As Integer = 1 To num - 2
                         ' With bEdgeDirection False, points are walked from the end angle back
@@ -242,7 +241,7 @@ Done: Return detSign
                 ElseIf cenPnt.pType = 2 Then
                     Dim th1 As Double = System.Math.Atan2(startPnt.y - cenPnt.y, startPnt.x - cenPnt.x)
                     Dim th2 As Double = System.Math.Atan2(endPnt.y - cenPnt.y, endPnt.x - cenPnt.x)
-                    If th1 <= th2 Then th1 += 2 * pi
+                    If th1 <= th2 Then th1 += 2 * System.Math.PI
                     Dim num As Integer = System.Math.Floor((th1 - th2) / 0.02)
                     For i As Integer = 1 To num - 2
                         Dim th As Double = th2 + i * 0.02
@@ -255,7 +254,6 @@ Done: Return detSign
             End If
             addArcPoints = ptCounter
         Catch ex As Exception
-            addArcPoints = 0
             Throw
         End Try
     End Function
